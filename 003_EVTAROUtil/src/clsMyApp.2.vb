@@ -135,7 +135,7 @@ Partial Public Class clsMyApp
     End Sub
     Public Function XMLData(ByVal Value As String, ByVal varDataType As MyDataType) As String
         Select Case varDataType
-            Case MyDataType.vbMsgStr
+            Case MyDataType.StringType
                 ' The length is checked before trimming, so whitespace-only input still returns
                 ' "".
                 If Len(Value) > 0 Then
@@ -149,19 +149,19 @@ Partial Public Class clsMyApp
                     Exit Function
                 End If
                 XMLData = ""
-            Case MyDataType.vbMsgDec
+            Case MyDataType.NumericType
                 If IsNumeric(Value) Then
                     XMLData = Value
                 Else
                     XMLData = ""
                 End If
-            Case MyDataType.vbMsgDate
+            Case MyDataType.DateType
                 If IsDate(Value) Then
                     XMLData = StringToDate(Value, MsgDateFormat)
                     Exit Function
                 End If
                 XMLData = ""
-            Case MyDataType.vbMsgInt
+            Case MyDataType.NumericType0
                 ' Numeric input is passed through unchanged. Non-numeric input gives "0" here but
                 ' "" for decimals.
                 If IsNumeric(Value) Then

@@ -579,11 +579,11 @@ Partial Public Class clsMyApp
                     objResult = sqlCommand.ExecuteScalar()
                 Case clsMyApp.TypeExecuteSQL.ExecuteNonQuery
                     objResult = sqlCommand.ExecuteNonQuery()
-                Case clsMyApp.TypeExecuteSQL.FillDataSet
+                Case clsMyApp.TypeExecuteSQL.ExecuteReturnDataset
                     sqlDataAdapter.SelectCommand = sqlCommand
                     sqlDataAdapter.Fill(ds)
                     objResult = ds
-                Case clsMyApp.TypeExecuteSQL.FillDataTable
+                Case clsMyApp.TypeExecuteSQL.ExecuteReturnDatatable
                     sqlDataAdapter.SelectCommand = sqlCommand
                     sqlDataAdapter.Fill(dt)
                     objResult = dt
@@ -600,9 +600,9 @@ Partial Public Class clsMyApp
                     objResult = -1
                 Case clsMyApp.TypeExecuteSQL.ExecuteNonQuery
                     objResult = -1
-                Case clsMyApp.TypeExecuteSQL.FillDataSet
+                Case clsMyApp.TypeExecuteSQL.ExecuteReturnDataset
                     objResult = Nothing
-                Case clsMyApp.TypeExecuteSQL.FillDataTable
+                Case clsMyApp.TypeExecuteSQL.ExecuteReturnDatatable
                     objResult = Nothing
                 Case Else
                     MsgBox("^ ^ chưa thực hiện.", 0, 0)

@@ -23,7 +23,7 @@ Partial Public Class clsMyApp
     Function checkRunAccess() As Boolean
         checkRunAccess = isAccess
         If isAccess Then
-            MsgBox("Không thể thực hiện chức năng này." & vbCrLf & "Bạn phải dùng phiên bản đầy đủ để thực hiện chức năng này!")
+            MsgBox("Không thể thực hiện chức năng này." & vbCrLf & "Bạn phải dùng phiên bản đầy đủ để thực hiện chức năng này!", 0)
         End If
     End Function
 

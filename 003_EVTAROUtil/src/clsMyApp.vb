@@ -406,6 +406,7 @@ Partial Public Class clsMyApp
             End If
             '-----------------------
             m_Doc.Save(AppStartupPath & "\" & CONFIG_FILE)
+            RegWriteRegistry = True
         Catch ex As Exception
 
             RegWriteRegistry = False
