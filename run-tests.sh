@@ -4,7 +4,7 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 need=""
-for p in mono-complete xvfb xauth libreoffice-calc-nogui libreoffice-writer-nogui python3-pyftpdlib openssl; do
+for p in mono-complete xvfb xauth python3 python3-pyftpdlib libreoffice-calc-nogui libreoffice-writer-nogui fonts-dejavu-core openssl; do
     dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then
@@ -15,6 +15,7 @@ fi
 dotnet build ECUSTOOL.slnx
 export MONO_IOMAP=all
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
-for t in 003_EVTAROUtil/tests/bin/Debug/net48/EVTAROUtil.Tests.dll; do
+for t in 003_EVTAROUtil/tests/bin/Debug/net48/EVTAROUtil.Tests.dll \
+         002_ECUSToolManualUpdate/tests/bin/Debug/net48/ECUSToolManualUpdate.Tests.dll; do
     xvfb-run -a mono "$runner" "$t" -parallel none
 done
