@@ -425,7 +425,7 @@ Partial Public Class clsMyApp
     '---------------------------------------------------------
     Public Function checkEmtySetDefault(ByVal pr As Object, ByVal DefaultValue As String) As String
         ' A DBNull or an empty string both yield DefaultValue.
-        If IsDBNull(pr) Or pr = "" Then Return DefaultValue
+        If IsDBNull(pr) OrElse pr = "" Then Return DefaultValue
         Return CStr(pr)
     End Function
     '---------------------------------------------------------

@@ -420,7 +420,7 @@ Partial Public Class clsMyApp
     End Function
     '-----------------------------------------------------------------------------
     Public Function DeEncodeHQ(ByVal strOriginal As String) As String
-        Return Base64_StrToBase64(strOriginal)
+        Return Base64_Base64ToStr(strOriginal)
     End Function
     '-----------------------------------------------------------------------------------------------------
     Public Function MaHoa(ByVal src As String, ByVal FStr As String) As String
