@@ -84,7 +84,7 @@ Public Class UpdateOnlineTests
     Private Function DaChay() As String
         Dim log = Path.Combine(UpdateDir, "ran.log")
         For i = 1 To 100
-            If File.Exists(log) Then Return File.ReadAllText(log).Trim()
+            If File.Exists(log) AndAlso File.ReadAllText(log).EndsWith(vbLf) Then Return File.ReadAllText(log).Trim()
             Threading.Thread.Sleep(100)
         Next
         Return Nothing
