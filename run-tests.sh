@@ -16,6 +16,7 @@ dotnet build ECUSTOOL.slnx
 export MONO_IOMAP=all
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe
 for t in 003_EVTAROUtil/tests/bin/Debug/net48/EVTAROUtil.Tests.dll \
-         002_ECUSToolManualUpdate/tests/bin/Debug/net48/ECUSToolManualUpdate.Tests.dll; do
+         002_ECUSToolManualUpdate/tests/bin/Debug/net48/ECUSToolManualUpdate.Tests.dll \
+         001_CyviZo/tests/bin/Debug/net48/ECUSTOOL.Tests.dll; do
     xvfb-run -a mono "$runner" "$t" -parallel none
 done

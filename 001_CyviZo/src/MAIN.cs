@@ -19,6 +19,7 @@ namespace CyviZo
         /// Handed to the online update form each time the update link is clicked.
         /// </summary>
         public static string LastUpdate = "01/03/2017";
+        public static bool isFastView;
         private IContainer components = null;
 
         public MAIN()

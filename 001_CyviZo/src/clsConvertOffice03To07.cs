@@ -268,10 +268,10 @@ namespace CyviZo
                 if (File.Exists(filePath))
                 {
                     // A fileType of "0" takes the PDF branch, which does nothing at all while
-                    // frmMain.isFastView is true.
+                    // MAIN.isFastView is true.
                     if (fileType == "0")
                     {
-                        if (!frmMain.isFastView)
+                        if (!MAIN.isFastView)
                         {
                             try
                             {

@@ -3,7 +3,6 @@ using System.Data;
 using System.Drawing;
 using System.IO;
 using System.Windows.Forms;
-using CyviZo.Modules;
 using EVTAROUtilC;
 using ESignLibrary;
 using System.Configuration;

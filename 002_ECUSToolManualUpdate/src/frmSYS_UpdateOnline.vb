@@ -43,7 +43,7 @@ Public Class frmSYS_UpdateOnline
                 Process.Start(Application.StartupPath & "\Update\ECUSTOOLUpdate.exe", 1)
 
 
-                activeProcess = GetaProcess("ECUSTOOL.exe")
+                activeProcess = GetaProcess("ECUSTOOL")
                 If Not activeProcess Is Nothing Then
                     activeProcess.Kill()
                 End If
