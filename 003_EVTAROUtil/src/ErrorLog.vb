@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Nhật ký lỗi: mỗi lần ghi thêm một mục vào ErrorLog.txt trong thư mục chương trình.

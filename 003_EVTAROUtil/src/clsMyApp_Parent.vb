@@ -2,7 +2,6 @@ Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text
-Imports System.Windows.Forms
 Imports System.Xml
 Imports Microsoft.Win32
 

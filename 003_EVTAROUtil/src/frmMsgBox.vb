@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Hộp thông báo của chương trình: hiện Message với các nút theo StyleMessage (giá trị MsgBoxStyle);
 ''' DefaultCommand là thứ tự (từ 0) của nút mặc định; ResultMessage là MsgBoxResult của nút được bấm.

@@ -1,6 +1,5 @@
 Imports EVTARO.Util
 Imports Mono.Data.Sqlite
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' U10: the database calls, on a SQLite connection handed in as a caller would (SQL Server can't

@@ -1,5 +1,4 @@
 Imports EVTARO.Util
-Imports System.Windows.Forms
 
 ''' <summary>U9: form helpers.</summary>
 Public Class FormTests

@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Test helper: runs an action and answers every modal dialog it opens. Each dialog's caption and
 ''' the text of its controls are recorded; the dialog is then answered by clicking the button whose

@@ -1,5 +1,4 @@
 Imports EVTARO.Util
-Imports System.Windows.Forms
 
 ''' <summary>U4: dialogs and errors.</summary>
 Public Class HopThoaiTests

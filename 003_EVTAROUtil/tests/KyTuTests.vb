@@ -1,5 +1,4 @@
 Imports EVTARO.Util
-Imports System.Windows.Forms
 
 ''' <summary>U6: character checks against the EDI templates.</summary>
 Public Class KyTuTests
