@@ -103,21 +103,9 @@ Public Class clsMyApp_Parent
     End Function
 
     Public Function SQLOpenDataTable(ByVal SQLString As String, ByVal tableName As String) As DataTable
-        Dim dt As New DataTable(tableName)
-        Try
-            glbCommand.CommandText = SQLString
-            glbCommand.Connection = glbConn
-            glbDataAdapter.SelectCommand = glbCommand
-            glbDataAdapter.Fill(dt)
-            Return dt
-        Catch ex As Exception
-            Try
-                ErrorLog.WriteToErrorLog(SQLString, "SQL", "Loi SQL")
-                ErrHandle(ex, "SQLOpenDataTable", "")
-            Catch ex2 As Exception
-            End Try
-            Return Nothing
-        End Try
+        Dim dsSet As DataSet = SQLOpenDataSet(SQLString, tableName)
+        If dsSet Is Nothing Then Return Nothing
+        Return dsSet.Tables(0)
     End Function
 
     ''' <summary>
