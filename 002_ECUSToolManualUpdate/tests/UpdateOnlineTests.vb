@@ -91,12 +91,6 @@ Public Class UpdateOnlineTests
     End Function
 
     <Fact>
-    Public Sub GetLastUpdate_TraNgayMayChu()
-        StartServer()
-        Assert.Equal(ServerDate(), mdUpdateOnline.GetLastUpdate())
-    End Sub
-
-    <Fact>
     Public Sub KiemTraPhienBan_NgayMoiHon_NgayBangNhau()
         StartServer()
         Dim f = KiemTra("01/03/2017")

@@ -10,7 +10,7 @@ Partial Public Class clsMyApp
 #Region "Insert Menu and Menu same Components"
     Public Sub insertMenu(ByVal frm As Form)
         ' The first pass only counts menu entries to size ArrMenu before the second pass fills it.
-        ' It counts the top level and the second and third levels.
+        ' It counts all four levels.
         Dim countMenu As Integer = 0
         For Each ctrl_Frm As Object In frm.Controls
 
@@ -34,6 +34,11 @@ Partial Public Class clsMyApp
                                 If GetSubClassMenuNext = "System.Windows.Forms.ToolStripMenuItem" Then
                                     Dim GetSubMenuNext As String = menuChildChild.name
                                     countMenu = countMenu + 1
+                                    For Each menuChildChildChild As Object In menuChildChild.DropDownItems
+                                        If menuChildChildChild.GetType.ToString = "System.Windows.Forms.ToolStripMenuItem" Then
+                                            countMenu = countMenu + 1
+                                        End If
+                                    Next
                                 End If
                             Next
                         End If
@@ -162,8 +167,7 @@ Partial Public Class clsMyApp
                                     End If
 
                                     ' This fourth level is the deepest one walked. Its entries are
-                                    ' stored and recorded like the others, but they are not
-                                    ' counted in the first pass.
+                                    ' counted, stored and recorded like the others.
                                     For Each menuChildChildChild As Object In menuChildChild.DropDownItems
                                         Dim GetSubClassMenuLast As String = menuChildChildChild.GetType.ToString
                                         If GetSubClassMenuLast = "System.Windows.Forms.ToolStripMenuItem" Then

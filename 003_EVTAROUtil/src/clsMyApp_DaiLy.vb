@@ -140,11 +140,10 @@ Partial Public Class clsMyApp
     ' thoi gian giu cho
     Public Sub WaitSeconds(ByVal prTime As Integer)
         Dim a As Integer = 0
-        Dim prPrev As Integer = 0
+        Dim prPrev As Integer = CInt(Microsoft.VisualBasic.DateAndTime.Second(Microsoft.VisualBasic.DateAndTime.Now))
         ' Busy loop on the calling thread that counts changes of the clock's seconds field. prPrev
-        ' starts at 0, so the first pass already counts unless the current second is 0. For
-        ' example, prTime = 3 returns after about 1–2 seconds, or 2–3 if it starts on second 0.
-        ' prTime = 0 returns at once.
+        ' starts at the current second, so each counted change is a real tick: prTime = 3 returns
+        ' after 2–3 seconds. prTime = 0 returns at once.
         While 1
             If a = prTime Then
                 Exit While

@@ -119,7 +119,13 @@ Public Class CSDLTests
         heThong.DropDownItems.Add(troGiup)
         heThong.DropDownItems.Add(New ToolStripSeparator)
         troGiup.DropDownItems.Add(New ToolStripMenuItem("Nhóm") With {.Name = "mnuHeThong_QuanlyNSD", .Tag = "mnu1Hepl"})
-        If coThuCong Then troGiup.DropDownItems.Add(New ToolStripMenuItem("Thủ công") With {.Name = "mnuThuCong"})
+        If coThuCong Then
+            Dim thuCong As New ToolStripMenuItem("Thủ công") With {.Name = "mnuThuCong"}
+            troGiup.DropDownItems.Add(thuCong)
+            ' The fourth level, two items under a third-level one.
+            thuCong.DropDownItems.Add(New ToolStripMenuItem("Nhập") With {.Name = "mnuThuCong_Nhap", .Tag = "mnuThuCong"})
+            thuCong.DropDownItems.Add(New ToolStripMenuItem("Xem") With {.Name = "mnuThuCong_Xem", .Tag = "mnuThuCong"})
+        End If
         Dim frm As New Form
         Dim menu As New MenuStrip
         menu.Items.Add(heThong)
@@ -134,16 +140,16 @@ Public Class CSDLTests
         app.insertMenu(MenuForm(True))
         app.insertMenu(MenuForm(True))
         Dim dt As DataTable = app.SQLOpenDataTable("SELECT * FROM SYSAPPMENU ORDER BY MenuID", "SYSAPPMENU")
-        Assert.Equal({"mnuHeThong|0|", "mnu1Hepl|1|ToolHelp", "mnuHeThong_QuanlyNSD|2|", "mnuThuCong|0|"},
+        Assert.Equal({"mnuHeThong|0|", "mnu1Hepl|1|ToolHelp", "mnuHeThong_QuanlyNSD|2|", "mnuThuCong|0|", "mnuThuCong_Nhap|4|", "mnuThuCong_Xem|4|"},
                      dt.Rows.Cast(Of DataRow).Select(Function(r) r("MenuCode") & "|" & r("ParentID") & "|" & r("MenuBar")))
         Assert.True(app.isMenuParent(1))
         Assert.False(app.isMenuParent(3))
-        Assert.Equal(4L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_USER WHERE UserID=1"))
-        Assert.Equal(4L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_GROUP"))
+        Assert.Equal(6L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_USER WHERE UserID=1"))
+        Assert.Equal(6L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_GROUP"))
 
         ' A menu gone from the form is deleted with its rights.
         app.insertMenu(MenuForm(False))
-        Assert.Equal(0L, Chay("SELECT COUNT(*) FROM SYSAPPMENU WHERE MenuCode='mnuThuCong'"))
+        Assert.Equal(0L, Chay("SELECT COUNT(*) FROM SYSAPPMENU WHERE MenuCode LIKE 'mnuThuCong%'"))
         Assert.Equal(3L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_USER"))
         ' Without users or groups no rights are kept.
         Chay("DELETE FROM SYSAPPUSER; DELETE FROM SYSAPPUSERGROUP;")
@@ -164,7 +170,7 @@ Public Class CSDLTests
         Dim quyen As String = String.Join(",", app.SQLOpenDataTable("SELECT UserGroupID, COUNT(*) AS N, SUM(Edited) AS E FROM SYSAPPMENU_GROUP GROUP BY UserGroupID", "Q").
                                          Rows.Cast(Of DataRow).Select(Function(r) r("UserGroupID") & ":" & r("N") & ":" & r("E")))
         ' The admin group may edit every menu; users and viewers get all but mnuHeThong_QuanlyNSD, viewers read only.
-        Assert.Equal("1:4:-4,2:3:-3,3:3:0", quyen)
+        Assert.Equal("1:6:-6,2:5:-5,3:5:0", quyen)
     End Sub
 
     <Fact>

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Test helper: runs an action and answers every modal dialog it opens. Each dialog's caption and
 ''' the text of its controls are recorded; the dialog is then answered by clicking the button whose
-''' text is nutBam, or closed.
+''' text is nutBam, or closed. The text of its default (Accept) button ends the record in [ ].
 ''' </summary>
 Module HopThoai
     Function TraLoi(ByVal hanhDong As Action, Optional ByVal nutBam As String = Nothing) As List(Of String)
@@ -11,7 +11,7 @@ Module HopThoai
             Sub()
                 For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                     If Not f.Modal OrElse Not f.Visible Then Continue For
-                    daThay.Add(f.Name & "|" & f.Text & "|" & NoiDung(f))
+                    daThay.Add(f.Name & "|" & f.Text & "|" & NoiDung(f) & "[" & If(f.AcceptButton Is Nothing, "", CType(f.AcceptButton, Control).Text) & "]")
                     Dim nut As Control = TimNut(f, nutBam)
                     If nut IsNot Nothing Then CType(nut, Button).PerformClick() Else f.Close()
                 Next

@@ -19,15 +19,13 @@ Public Class HopThoaiTests
 
     <Fact>
     Public Sub MsgBox_KieuNutVaNutMacDinh()
-        Dim f As New frmMsgBox With {.StyleMessage = MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Critical, .DefaultCommand = 2}
-        Dim nut As String = Nothing
-        TraLoi(Sub() f.ShowDialog(), "&Thử lại")
-        Assert.Equal(MsgBoxResult.Retry, CType(f.ResultMessage, MsgBoxResult))
-        Assert.Equal("&Bỏ qua", CType(f.AcceptButton, Button).Text)
+        Dim kq As Long
+        Dim thay = TraLoi(Sub() kq = app.MsgBox("Lỗi đọc tệp", MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Critical, 2), "&Thử lại")
+        Assert.Equal(MsgBoxResult.Retry, CType(kq, MsgBoxResult))
+        Assert.EndsWith("|[&Bỏ qua]", thay.Single())
         ' Closed without a button: Cancel.
-        f = New frmMsgBox With {.StyleMessage = MsgBoxStyle.OkOnly}
-        TraLoi(Sub() f.ShowDialog())
-        Assert.Equal(MsgBoxResult.Cancel, CType(f.ResultMessage, MsgBoxResult))
+        TraLoi(Sub() kq = app.MsgBox("Xong", MsgBoxStyle.OkOnly))
+        Assert.Equal(MsgBoxResult.Cancel, CType(kq, MsgBoxResult))
     End Sub
 
     <Fact>

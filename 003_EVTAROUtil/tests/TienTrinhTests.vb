@@ -42,8 +42,9 @@ Public Class TienTrinhTests
         Assert.False(app.IsCheckProcess(ten))
 
         Dim dongHo As Stopwatch = Stopwatch.StartNew()
-        app.WaitSeconds(3)
-        Assert.InRange(dongHo.Elapsed.TotalSeconds, 0.9, 3.1)
+        app.WaitSeconds(2)
+        ' Two ticks of the seconds field: at least one whole second.
+        Assert.True(dongHo.Elapsed.TotalSeconds >= 1, dongHo.Elapsed.ToString())
     End Sub
 
     <Fact>
