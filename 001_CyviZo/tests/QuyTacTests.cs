@@ -75,13 +75,15 @@ namespace ECUSTOOL.Tests
             string ra = Directory.CreateDirectory(Path.Combine(Tmp, "ra")).FullName;
             Truong<TextBox>(f, "txtSavePath").Text = ra;
             DataGridView grd = Truong<DataGridView>(f, "grdFileCanKy");
-            // Page 3 fails on the one-page file, also after the rewrite through PDFTech.
+            // Page 3 fails on the one-page file; the rewrite through PDFTech is refused for want of a licence.
             f.trang = 3;
             Goi(f, "grdFileCanKy_DragDrop", grd, Tha(mot, ba));
-            string tomTat = null;
+            string tomTat = null, loi = null;
             Khi<frmSignConfig>(c => c.Close()); // cancelled: signs with the current values
+            Khi<Form>(mb => { loi = mb.Text + "|" + NoiDungMessageBox(mb); mb.Close(); }, mb => mb.GetType().Name == "MessageBoxForm");
             Khi<frmMsgBox>(b => { tomTat = b.Message; b.Close(); });
             Goi(f, "btnSign_Click", null, EventArgs.Empty);
+            Assert.Equal("Error|The PDFTech license key is not valid.", loi);
             Assert.Equal("Ký thành công: 1 tệp\ntrên tổng số: 2 tệp cần ký!", tomTat);
             grd.Refresh(); // painting marks the failed row
             Assert.Equal(new[] { "Ký lỗi", "Chưa ký" }, Cot(grd, "Ky"));
@@ -94,7 +96,7 @@ namespace ECUSTOOL.Tests
             Goi(f, "xóaToànBộDanhSáchTệpToolStripMenuItem_Click", null, EventArgs.Empty);
             Goi(f, "grdFileCanKy_DragDrop", grd, Tha(hong, mot));
             f.trang = 0;
-            string loi = null;
+            loi = null;
             Khi<Form>(mb => { loi = mb.Text + "|" + NoiDungMessageBox(mb); mb.Close(); }, mb => mb.GetType().Name == "MessageBoxForm");
             tomTat = null;
             Khi<frmSignConfig>(c => c.Close());

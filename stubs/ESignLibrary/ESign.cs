@@ -82,7 +82,8 @@ namespace ESignLibrary
                 using (FileStream fs = new FileStream(outPath, FileMode.Create))
                 {
                     created = true;
-                    PdfStamper stamper = PdfStamper.CreateSignature(reader, fs, '\0');
+                    // Appended as an incremental update, so earlier signatures stay valid.
+                    PdfStamper stamper = PdfStamper.CreateSignature(reader, fs, '\0', null, true);
                     PdfSignatureAppearance sap = stamper.SignatureAppearance;
                     sap.SetVisibleSignature(new iTextSharp.text.Rectangle(x, y, x + signWidth, y + signHeight), page, null);
                     sap.Acro6Layers = true;

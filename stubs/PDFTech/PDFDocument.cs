@@ -1,11 +1,10 @@
-// Stand-in for the outside library PDFTech (PDFTech.PDFDocument), which can't be had here: a
-// working replacement with only the members frmEsign calls. A new document for a path starts
-// with one blank page; LoadPdf appends the pages of a PDF; Save writes all pages to the path as
-// a rewritten PDF through iTextSharp.LGPLv2.Core's PdfCopy and lets the sources go. License is
-// kept and not checked.
+// Stand-in for the outside library PDFTech (PDFTech.PDFDocument), which can't be had here: only
+// the members frmEsign calls. A new document for a path starts with one blank page; LoadPdf reads
+// a PDF through iTextSharp.LGPLv2.Core and appends its pages. The real library checks License
+// before it writes; this stand-in holds no valid key and refuses every key, so Save writes
+// nothing and answers false with the licence error.
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Text;
 using iTextSharp.text;
 using iTextSharp.text.pdf;
@@ -16,7 +15,6 @@ namespace PDFTech
     {
         public static string License;
 
-        string path;
         // One entry per page: the reader and page number it comes from, or null for a blank page.
         List<KeyValuePair<PdfReader, int>> list = new List<KeyValuePair<PdfReader, int>>();
         List<PdfReader> readers = new List<PdfReader>();
@@ -28,7 +26,6 @@ namespace PDFTech
 
         public PDFDocument(string path)
         {
-            this.path = path;
             list.Add(new KeyValuePair<PdfReader, int>(null, 0));
             Pages = new PDFPages(list);
         }
@@ -43,30 +40,10 @@ namespace PDFTech
 
         public bool Save()
         {
-            try
-            {
-                using (FileStream fs = new FileStream(path, FileMode.Create))
-                {
-                    Document d = new Document();
-                    PdfCopy copy = new PdfCopy(d, fs);
-                    d.Open();
-                    foreach (KeyValuePair<PdfReader, int> p in list)
-                        if (p.Key == null) copy.AddPage(PageSize.A4, 0);
-                        else copy.AddPage(copy.GetImportedPage(p.Key, p.Value));
-                    d.Close();
-                }
-                return true;
-            }
-            catch (Exception ex)
-            {
-                Error = ex.Message;
-                return false;
-            }
-            finally
-            {
-                // The source files are let go once written.
-                foreach (PdfReader r in readers) r.Close();
-            }
+            // The source files are let go; nothing is written without a valid licence.
+            foreach (PdfReader r in readers) r.Close();
+            Error = "The PDFTech license key is not valid.";
+            return false;
         }
 
         public void Abort()
