@@ -30,10 +30,10 @@ Public Class frmSYS_UpdateOnline
             txtMsg.Text &= vbCrLf & "Downloading ECUSTOOLUpdate ..."
             strMsg = txtMsg.Text
             lblTotalByte.Visible = True
-            CopyURLToFile("http://www.updates.example/ecus/ECUSTOOLUpdate.EXE")
+            Dim daTai As Boolean = CopyURLToFile("http://www.updates.example/ecus/ECUSTOOLUpdate.EXE")
             ProgressBar1.Value = ProgressBar1.Maximum
             txtMsg.Text &= vbCrLf & "Thực hiện update ECUSTOOLUpdate ..."
-            If Microsoft.VisualBasic.FileIO.FileSystem.FileExists(Application.StartupPath & "\Update\ECUSTOOLUpdate.exe") Then
+            If daTai AndAlso Microsoft.VisualBasic.FileIO.FileSystem.FileExists(Application.StartupPath & "\Update\ECUSTOOLUpdate.exe") Then
                 Dim activeProcess As Process = GetaProcess("ECUSTOOLUpdater")
                 If Not activeProcess Is Nothing Then
                     activeProcess.Kill()
@@ -50,8 +50,12 @@ Public Class frmSYS_UpdateOnline
 
                 Application.Exit()
             End If
+            cmdRefresh.Enabled = True
+            cmdCapNhat.Enabled = True
             Me.Cursor = Cursors.Default
         Catch ex As Exception
+            cmdRefresh.Enabled = True
+            cmdCapNhat.Enabled = True
             Me.Cursor = Cursors.Default
 
             Try
@@ -67,22 +71,24 @@ Public Class frmSYS_UpdateOnline
         Dim curDir As String = System.Reflection.Assembly.GetEntryAssembly().GetName().Name
         CopyURLToFile = False
         Try
-            Dim request As System.Net.WebClient = New WebClient()
-            Dim response As System.IO.StreamReader
-            response = New System.IO.StreamReader(request.OpenRead(RemoteUri))
-            strVersion = response.ReadToEnd
-            response.Close()
-            If strVersion <> "" Then
-                Dim mang() As String
-                mang = Split(strVersion, "|")
-                If mang(0) > Application.ProductVersion Then
-                    request.DownloadFile(RemoteUri, Application.StartupPath & "\Update\ECUSTOOLUpdate.exe")
-                    CopyURLToFile = True
+            Using request As System.Net.WebClient = New WebClient()
+                Dim response As System.IO.StreamReader
+                response = New System.IO.StreamReader(request.OpenRead(RemoteUri))
+                Using response
+                    strVersion = response.ReadToEnd
+                End Using
+                If strVersion <> "" Then
+                    Dim mang() As String
+                    mang = Split(strVersion, "|")
+                    If mang(0) > Application.ProductVersion Then
+                        request.DownloadFile(RemoteUri, Application.StartupPath & "\Update\ECUSTOOLUpdate.exe")
+                        CopyURLToFile = True
+                    End If
                 End If
-            End If
+            End Using
 
         Catch ex As Exception
-            CopyURLToFile = True
+            CopyURLToFile = False
             Try
                 ErrorLog.ErrHandle(ex, "CopyURLFile", Nothing, "")
             Catch ex1 As Exception
@@ -125,6 +131,11 @@ Public Class frmSYS_UpdateOnline
         Catch ex As Exception
             myMouseFree()
             cmdRefresh.Enabled = True
+            cmdCapNhat.Enabled = False
+            Try
+                ErrorLog.ErrHandle(ex, "ThongBaoPhienBanMoi", Me, "")
+            Catch ex1 As Exception
+            End Try
         End Try
     End Sub
 

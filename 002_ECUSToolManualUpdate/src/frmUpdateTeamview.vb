@@ -28,17 +28,21 @@ Public Class frmUpdateTeamview
             txtMsg.Text = txtMsg.Text + vbCrLf & "Thực hiện download... "
             strMsg = txtMsg.Text
             lblTotalByte.Visible = True
-            CopyURLToFile(TEAMVIEW_URL_DOWNLOAD)
+            Dim daTai As Boolean = CopyURLToFile(TEAMVIEW_URL_DOWNLOAD)
             ProgressBar1.Value = ProgressBar1.Maximum
-            If myFile.FileExists(myApp.AppStartupPath & "\Update\" & TEAMVIEW_UPDATE_DOWNLOAD_FILE_COMPLETE) Then
+            If daTai AndAlso myFile.FileExists(myApp.AppStartupPath & "\Update\" & TEAMVIEW_UPDATE_DOWNLOAD_FILE_COMPLETE) Then
                 '//Thực hiện chương trình update
                 Me.Close()
                 Shell(myApp.AppStartupPath & "\Update\" & TEAMVIEW_UPDATE_DOWNLOAD_FILE_COMPLETE, vbNormalFocus)
             End If
             cmdDong.Enabled = True
+            cmdRefresh.Enabled = True
+            cmdCapNhat.Enabled = True
             myMouseFree(Me)
         Catch ex As Exception
             cmdDong.Enabled = True
+            cmdRefresh.Enabled = True
+            cmdCapNhat.Enabled = True
             myMouseFree(Me)
             Try
                 Call ErrorLog.ErrHandle(ex, "Save")
@@ -110,21 +114,24 @@ Public Class frmUpdateTeamview
         valReturn = False
         Try
             wc = New System.Net.WebClient()
-            MyReader = New IO.StreamReader(wc.OpenRead(RemoteUri))
-            strDocumentElement = MyReader.ReadToEnd()
-            MyReader.Close()
+            Using wc
+                MyReader = New IO.StreamReader(wc.OpenRead(RemoteUri))
+                Using MyReader
+                    strDocumentElement = MyReader.ReadToEnd()
+                End Using
 
-            If strDocumentElement <> "" Then
-                SplitArray = Split(strDocumentElement, "|")
+                If strDocumentElement <> "" Then
+                    SplitArray = Split(strDocumentElement, "|")
 
-                If SplitArray(0) > Application.ProductVersion Then
-                    wc.DownloadFile(RemoteUri, Application.StartupPath & "\Update\" & TEAMVIEW_UPDATE_DOWNLOAD_FILE_COMPLETE)
-                    valReturn = True
+                    If SplitArray(0) > Application.ProductVersion Then
+                        wc.DownloadFile(RemoteUri, Application.StartupPath & "\Update\" & TEAMVIEW_UPDATE_DOWNLOAD_FILE_COMPLETE)
+                        valReturn = True
+                    End If
                 End If
-            End If
+            End Using
 
         Catch ex As Exception
-            valReturn = True
+            valReturn = False
             Try
                 Call ErrorLog.ErrHandle(ex, "CopyURLFile")
             Catch ex1 As Exception

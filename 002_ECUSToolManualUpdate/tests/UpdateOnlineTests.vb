@@ -119,6 +119,31 @@ Public Class UpdateOnlineTests
     End Sub
 
     <Fact>
+    Public Sub ThucHien_TaiLoi_KhongChayBanCapNhatCu()
+        File.Copy(Path.Combine(ServerDir, "data", "ECUSTOOLUpdate.exe"), Path.Combine(UpdateDir, "ECUSTOOLUpdate.exe"))
+        StartServer()
+        Dim f As New frmSYS_UpdateOnline With {.lastUpdate = "01/03/2017"}
+        Dim hopLoi As EVTARO.Util.frmErrHandle = Nothing
+        OnTimer(Function()
+                    hopLoi = Application.OpenForms.OfType(Of EVTARO.Util.frmErrHandle)().FirstOrDefault()
+                    If hopLoi Is Nothing Then Return False
+                    hopLoi.Close()
+                    Return True
+                End Function)
+        OnTimer(Function()
+                    If Not f.cmdCapNhat.Enabled Then Return False
+                    WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & FreePort())
+                    f.cmdCapNhat.PerformClick()
+                    f.Close()
+                    Return True
+                End Function)
+        f.ShowDialog()
+        Assert.Equal("CopyURLFile", hopLoi.Text)
+        Assert.Null(DaChay())
+        Assert.False(f.IsDisposed)
+    End Sub
+
+    <Fact>
     Public Sub TeamViewer_TaiVaChay()
         StartServer()
         Dim f As New frmUpdateTeamview
