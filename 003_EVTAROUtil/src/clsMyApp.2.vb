@@ -22,7 +22,7 @@ Partial Public Class clsMyApp
                 ' For example, "Root/A/B" gives element "B" under "Root/A".
                 Dim arrNameNode() As String = Split(nNode, "/")
                 nameNode = arrNameNode(UBound(arrNameNode))
-                Dim parentNameNode As String = Replace(nNode, "/" & nameNode, "")
+                Dim parentNameNode As String = Microsoft.VisualBasic.Left(nNode, Len(nNode) - Len(nameNode) - 1)
                 pNode = oXml.CreateNode(XmlNodeType.Element, nameNode, "")
                 pNode.InnerText = valueNode
                 pNodeParent = oXml.SelectSingleNode(parentNameNode)
@@ -45,6 +45,10 @@ Partial Public Class clsMyApp
             End If
 
         Catch ex As Exception
+            Try
+                ErrHandle(ex, "writeToFileConfig", "")
+            Catch ex1 As Exception
+            End Try
         End Try
     End Sub
 
@@ -91,7 +95,10 @@ Partial Public Class clsMyApp
             oXml.Load(AppStartupPath & "\" & CONFIG_FILE)
             writeToFileConfig(oXml, nameNode, valueNode)
         Catch ex As Exception
-
+            Try
+                ErrHandle(ex, "writeNodeFileConfig", "")
+            Catch ex1 As Exception
+            End Try
         End Try
     End Sub
 

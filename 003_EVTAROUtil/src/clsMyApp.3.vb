@@ -84,9 +84,9 @@ Partial Public Class clsMyApp
                                 ' The SQL Server branch uses N'...' literals so Unicode menu text
                                 ' is kept. Single quotes are doubled in both branches, so a name
                                 ' like "Bob's" is stored as 'Bob''s'.
-                                strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values(N'" & Replace(Trim(menuParent.text), "'", "''") & "', '" & "frm" & "'," & GetIDMenuFather & ", N'" & Replace(Trim(menuParent.Name), "'", "''") & "')"
+                                strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values(N'" & Replace(Trim(menuParent.text), "'", "''") & "', '" & Replace(frm.Name, "'", "''") & "'," & GetIDMenuFather & ", N'" & Replace(Trim(menuParent.Name), "'", "''") & "')"
                             Else
-                                strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values('" & Replace(Trim(menuParent.text), "'", "''") & "', '" & "frm" & "'," & GetIDMenuFather & ", '" & Replace(Trim(menuParent.Name), "'", "''") & "')"
+                                strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values('" & Replace(Trim(menuParent.text), "'", "''") & "', '" & Replace(frm.Name, "'", "''") & "'," & GetIDMenuFather & ", '" & Replace(Trim(menuParent.Name), "'", "''") & "')"
                             End If
                         Else
                             If isAccess = False Then
@@ -118,9 +118,9 @@ Partial Public Class clsMyApp
                                 Check = CheckMenu(menuChild.Name) = 0
                                 If Check = True Then
                                     If isAccess = False Then
-                                        strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values(N'" & Replace(Trim(menuChild.text), "'", "''") & "', '" & "frm" & "'," & GetIDMenu & ", N'" & Replace(Trim(menuChild.Name), "'", "''") & "')"
+                                        strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values(N'" & Replace(Trim(menuChild.text), "'", "''") & "', '" & Replace(frm.Name, "'", "''") & "'," & GetIDMenu & ", N'" & Replace(Trim(menuChild.Name), "'", "''") & "')"
                                     Else
-                                        strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values('" & Replace(Trim(menuChild.text), "'", "''") & "', '" & "frm" & "'," & GetIDMenu & ", '" & Replace(Trim(menuChild.Name), "'", "''") & "')"
+                                        strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values('" & Replace(Trim(menuChild.text), "'", "''") & "', '" & Replace(frm.Name, "'", "''") & "'," & GetIDMenu & ", '" & Replace(Trim(menuChild.Name), "'", "''") & "')"
                                     End If
                                 Else
                                     If isAccess = False Then
@@ -149,9 +149,9 @@ Partial Public Class clsMyApp
                                         Check = CheckMenu(menuChildChild.Name) = 0
                                         If Check = True Then
                                             If isAccess = False Then
-                                                strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values(N'" & Replace(Trim(menuChildChild.text), "'", "''") & "', '" & "frm" & "'," & GetIDMenuNext & ", N'" & Replace(Trim(menuChildChild.Name), "'", "''") & "')"
+                                                strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values(N'" & Replace(Trim(menuChildChild.text), "'", "''") & "', '" & Replace(frm.Name, "'", "''") & "'," & GetIDMenuNext & ", N'" & Replace(Trim(menuChildChild.Name), "'", "''") & "')"
                                             Else
-                                                strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values('" & Replace(Trim(menuChildChild.text), "'", "''") & "', '" & "frm" & "'," & GetIDMenuNext & ", '" & Replace(Trim(menuChildChild.Name), "'", "''") & "')"
+                                                strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values('" & Replace(Trim(menuChildChild.text), "'", "''") & "', '" & Replace(frm.Name, "'", "''") & "'," & GetIDMenuNext & ", '" & Replace(Trim(menuChildChild.Name), "'", "''") & "')"
                                             End If
                                         Else
                                             If isAccess = False Then
@@ -185,9 +185,9 @@ Partial Public Class clsMyApp
                                                 Check = CheckMenu(menuChildChildChild.Name) = 0
                                                 If Check = True Then
                                                     If isAccess = False Then
-                                                        strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values(N'" & Replace(Trim(menuChildChildChild.text), "'", "''") & "', '" & "frm" & "'," & GetIDMenuLast & ", N'" & Replace(Trim(menuChildChildChild.Name), "'", "''") & "')"
+                                                        strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values(N'" & Replace(Trim(menuChildChildChild.text), "'", "''") & "', '" & Replace(frm.Name, "'", "''") & "'," & GetIDMenuLast & ", N'" & Replace(Trim(menuChildChildChild.Name), "'", "''") & "')"
                                                     Else
-                                                        strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values('" & Replace(Trim(menuChildChildChild.text), "'", "''") & "', '" & "frm" & "'," & GetIDMenuLast & ", '" & Replace(Trim(menuChildChildChild.Name), "'", "''") & "')"
+                                                        strSQL = "Insert into SYSAPPMENU(MenuName, MenuForm, ParentID, MenuCode) Values('" & Replace(Trim(menuChildChildChild.text), "'", "''") & "', '" & Replace(frm.Name, "'", "''") & "'," & GetIDMenuLast & ", '" & Replace(Trim(menuChildChildChild.Name), "'", "''") & "')"
                                                     End If
                                                 Else
                                                     If isAccess = False Then

@@ -40,7 +40,7 @@ Partial Public Class clsMyApp
             Return ds
         Catch ex As Exception
             Try
-                ErrorLog.WriteToErrorLog(strSQL, "SQL", "Loi SQL")
+                ErrorLog.WriteToErrorLog(SQLString, "SQL", "Loi SQL")
                 ErrHandle(ex, "SQLOpenDataSet", "")
             Catch exc As Exception
             End Try
@@ -62,7 +62,7 @@ Partial Public Class clsMyApp
             Return dt
         Catch ex As Exception
             Try
-                ErrorLog.WriteToErrorLog(strSQL, "SQL", "Loi SQL")
+                ErrorLog.WriteToErrorLog(SQLString, "SQL", "Loi SQL")
                 ErrHandle(ex, "SQLAddDataTableToDSG3", "")
             Catch exc As Exception
             End Try
@@ -109,7 +109,7 @@ Partial Public Class clsMyApp
             Return dt
         Catch ex As Exception
             Try
-                ErrorLog.WriteToErrorLog(strSQL, "SQL", "Loi SQL")
+                ErrorLog.WriteToErrorLog(SQLString, "SQL", "Loi SQL")
                 ErrHandle(ex, "SQLAddDataTableToDS", "")
             Catch exc As Exception
             End Try
@@ -129,7 +129,7 @@ Partial Public Class clsMyApp
             Return dt
         Catch ex As Exception
             Try
-                ErrorLog.WriteToErrorLog(strSQL, "SQL", "Loi SQL")
+                ErrorLog.WriteToErrorLog(SQLString, "SQL", "Loi SQL")
                 ErrHandle(ex, "SQLAddDataTableToDS", "")
             Catch exc As Exception
             End Try
@@ -495,13 +495,13 @@ Partial Public Class clsMyApp
         ' a negative Left.
         FRM.Left = CInt((intScreenWidth - 950) / 2)
         FRM.Top = 4
-        FRM.StartPosition = FormStartPosition.CenterParent
+        FRM.StartPosition = FormStartPosition.Manual
         Return FRM
     End Function
 
     Public Function GetNewCodeVNACCS5(ByVal objOldValue As Object, ByVal strTableName As String, ByVal strOldFieldName As String, ByVal strNewFieldName As String, Optional ByVal strSplit As String = ",") As Object
         Dim dt As DataTable
-        Dim objResult As Object = New Object()
+        Dim objResult As Object = Nothing
         Dim strQuery As String = String.Empty
         Try
             If objOldValue Is Nothing Then Return Nothing

@@ -198,6 +198,7 @@ Partial Public Class clsMyApp
 
             If Not sk1 Is Nothing Then
                 Value = sk1.GetValue(ValueName)
+                sk1.Close()
             End If
             RegReadRegistryWin = Value
         Catch ex As Exception
@@ -241,6 +242,7 @@ Partial Public Class clsMyApp
             ' Writing under LocalMachine usually needs elevated rights. A denied write lands in
             ' the Catch and returns False.
             sk1.SetValue(ValueName, Value)
+            sk1.Close()
             RegWriteRegistryWin = True
         Catch ex As Exception
             Try
@@ -252,10 +254,10 @@ Partial Public Class clsMyApp
     End Function
     '26.6.2018
     Function isValide_an(dsTokhai As DataSet, dshang As DataSet, MA_NGHIEP_VU As String, frm As Form, Optional Master As String = "") As String()
-        ' Checks only template fields whose Type is "an". Returns a 101-slot array filled from
-        ' index 0, with unused slots left Nothing. Any exception, such as a Field node without
-        ' Name or Type or a Name with no matching column, is reported and the function returns
-        ' Nothing.
+        ' Checks only template fields whose Type is "an". Returns a 101-slot array (grown by 100
+        ' slots whenever the detail rows fill it) filled from index 0, with unused slots left
+        ' Nothing. Any exception, such as a Field node without Name or Type or a Name with no
+        ' matching column, is reported and the function returns Nothing.
         Dim obj As Object
         Dim arrTextbox As String() = Nothing
         Dim i As Integer = 0
@@ -281,6 +283,7 @@ Partial Public Class clsMyApp
                             val_field_tx = dshang.Tables(0).Rows(k)(gt_tx) & ""
                             If kdl_tx = "an" Then
                                 If isCheck_Kytu_an(val_field_tx) = False Then
+                                    If sl_truong_khong_dat > UBound(arrTextbox) Then ReDim Preserve arrTextbox(sl_truong_khong_dat + 100)
                                     arrTextbox(sl_truong_khong_dat) = gt_tx
                                     sl_truong_khong_dat = sl_truong_khong_dat + 1
                                 End If
@@ -395,7 +398,7 @@ Partial Public Class clsMyApp
             Dim TextLength As Integer
             TextLength = Data.Length
             Dim NewText As New System.Text.StringBuilder(TextLength)
-            ReDim arrKytu_3(35)
+            ReDim arrKytu_3(Data.Length - 1)
             For nIndex = 0 To Data.Length - 1
                 c = strBadChars.IndexOf(Data.Chars(nIndex))
                 If c < 0 Then
@@ -469,7 +472,7 @@ Partial Public Class clsMyApp
             Dim TextLength As Integer
             TextLength = Data.Length
             Dim NewText As New System.Text.StringBuilder(TextLength)
-            ReDim arrKytu_3(200)
+            ReDim arrKytu_3(Data.Length - 1)
 
             For nIndex = 0 To Data.Length - 1
                 c = strBadChars.IndexOf(Data.Chars(nIndex))
@@ -501,29 +504,29 @@ Partial Public Class clsMyApp
     Sub NenFileTrongMotThuMuc(sPath As String, fileZip As String)
         Dim objFastZip As New ICSharpCode.SharpZipLib.Zip.FastZip()
         Dim arrListFile As New ArrayList()
-        Dim s As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(fileZip))
-        ' Every entry written after this is encrypted with this password, and extracting it
-        ' requires the same password.
-        s.Password = "ZIP_PASSWORD_PLACEHOLDER"
+        Using s As New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(fileZip))
+            ' Every entry written after this is encrypted with this password, and extracting it
+            ' requires the same password.
+            s.Password = "ZIP_PASSWORD_PLACEHOLDER"
 
-        Dim buffer As Byte()
-        For Each sFile As String In Directory.GetFiles(sPath)
-            Dim fi As New FileInfo(sFile)
-            Dim entry As New ICSharpCode.SharpZipLib.Zip.ZipEntry(fi.Name)
-            Dim fs As FileStream = File.OpenRead(sFile)
-            ' The whole file is read into memory. Convert.ToInt32 limits a file to Int32.MaxValue
-            ' bytes.
-            ReDim buffer(Convert.ToInt32(fs.Length) - 1)
-            fs.Read(buffer, 0, fs.Length)
-            entry.DateTime = fi.LastWriteTime
-            entry.Size = fs.Length
-            fs.Close()
-            s.PutNextEntry(entry)
-            s.Write(buffer, 0, buffer.Length)
-        Next
-        ' Finish writes the zip central directory. Without it the archive cannot be opened.
-        s.Finish()
-        s.Close()
+            Dim buffer As Byte()
+            For Each sFile As String In Directory.GetFiles(sPath)
+                Dim fi As New FileInfo(sFile)
+                Dim entry As New ICSharpCode.SharpZipLib.Zip.ZipEntry(fi.Name)
+                Using fs As FileStream = File.OpenRead(sFile)
+                    ' The whole file is read into memory. Convert.ToInt32 limits a file to
+                    ' Int32.MaxValue bytes.
+                    ReDim buffer(Convert.ToInt32(fs.Length) - 1)
+                    fs.Read(buffer, 0, fs.Length)
+                    entry.DateTime = fi.LastWriteTime
+                    entry.Size = fs.Length
+                End Using
+                s.PutNextEntry(entry)
+                s.Write(buffer, 0, buffer.Length)
+            Next
+            ' Finish writes the zip central directory. Without it the archive cannot be opened.
+            s.Finish()
+        End Using
     End Sub
 
 End Class

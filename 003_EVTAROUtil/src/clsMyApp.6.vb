@@ -25,39 +25,47 @@ Partial Public Class clsMyApp
 
     Public Sub GiaiNenThuMuc(ByVal sFile As String, ByVal newFolder As String)
         Dim content As ZipEntry
-        Dim decompressFS As New ZipInputStream(File.OpenRead(sFile))
-        decompressFS.Password = "ZIP_PASSWORD_PLACEHOLDER"
-        Dim s As New ICSharpCode.SharpZipLib.Zip.ZipFile(File.OpenRead(sFile))
-        Dim i As Integer = 0
-        For Each content In s
-            If Not content Is Nothing Then
-                ' The ZipFile supplies names and sizes while the ZipInputStream supplies the
-                ' decrypted bytes. GetNextEntry must run for every entry, skipped ones included,
-                ' or the stream reads the wrong entry's data.
-                decompressFS.GetNextEntry()
-                Dim targetPath As String = GetEntryPathInFolder(newFolder, content.Name)
-                If targetPath Is Nothing Then
-                    i = i + 1
-                    Continue For
-                End If
-                Dim decompressedFile As FileStream = File.Create(targetPath)
-                Dim size As Long = content.Size
-                Dim data As Byte()
-                ReDim data(size - 1)
-                ' Read returns 0 at the end of the current entry. An empty entry gets a
-                ' zero-length buffer and produces an empty file.
-                While (True)
-                    size = decompressFS.Read(data, 0, data.Length)
-                    If size > 0 Then
-                        decompressedFile.Write(data, 0, size)
-                    Else
-                        Exit While
+        Using decompressFS As New ZipInputStream(File.OpenRead(sFile))
+            decompressFS.Password = "ZIP_PASSWORD_PLACEHOLDER"
+            Using s As New ICSharpCode.SharpZipLib.Zip.ZipFile(File.OpenRead(sFile))
+                Dim i As Integer = 0
+                For Each content In s
+                    If Not content Is Nothing Then
+                        ' The ZipFile supplies names and sizes while the ZipInputStream supplies
+                        ' the decrypted bytes. GetNextEntry must run for every entry, skipped ones
+                        ' included, or the stream reads the wrong entry's data.
+                        decompressFS.GetNextEntry()
+                        Dim targetPath As String = GetEntryPathInFolder(newFolder, content.Name)
+                        If targetPath Is Nothing Then
+                            i = i + 1
+                            Continue For
+                        End If
+                        ' An entry's folders are created first; a folder entry needs nothing more.
+                        Directory.CreateDirectory(Path.GetDirectoryName(targetPath))
+                        If content.IsDirectory Then
+                            i = i + 1
+                            Continue For
+                        End If
+                        Using decompressedFile As FileStream = File.Create(targetPath)
+                            Dim size As Long = content.Size
+                            Dim data As Byte()
+                            ReDim data(size - 1)
+                            ' Read returns 0 at the end of the current entry. An empty entry gets a
+                            ' zero-length buffer and produces an empty file.
+                            While (True)
+                                size = decompressFS.Read(data, 0, data.Length)
+                                If size > 0 Then
+                                    decompressedFile.Write(data, 0, size)
+                                Else
+                                    Exit While
+                                End If
+                            End While
+                        End Using
                     End If
-                End While
-                decompressedFile.Close()
-            End If
-            i = i + 1
-        Next
+                    i = i + 1
+                Next
+            End Using
+        End Using
     End Sub
 
     ''' <summary>
@@ -193,11 +201,13 @@ Partial Public Class clsMyApp
 
 
     ''' <summary>
-    ''' Runs after each row the adapter sends. It writes the table's IDENT_CURRENT into column 0, so
-    ''' the first column must be the identity, and the DataTable name must match the database table.
+    ''' Runs after each row the adapter sends. For an inserted row it writes the identity that this
+    ''' connection's insert produced (@@IDENTITY) into column 0, so the first column must be the
+    ''' identity. Updated and deleted rows keep their keys.
     ''' </summary>
     Private Sub SQLAdapterRowUpdatedGetID(ByVal sender As Object, ByVal e As System.Data.SqlClient.SqlRowUpdatedEventArgs)
-        Dim commIDENT_CURRENT As New SqlCommand("SELECT IDENT_CURRENT('" & e.Row.Table.TableName & "')", e.Command.Connection)
+        If e.StatementType <> StatementType.Insert Then Return
+        Dim commIDENT_CURRENT As New SqlCommand("SELECT @@IDENTITY", e.Command.Connection)
         ' Uses the update's own transaction, so the query runs on the same connection inside that
         ' transaction.
         commIDENT_CURRENT.Transaction = e.Command.Transaction
@@ -308,6 +318,11 @@ Partial Public Class clsMyApp
             _FileStream.Close()
             _FileStream.Dispose()
         Catch ex As Exception
+            _FileStream.Close()
+            Try
+                ErrHandle(ex, "UploadFile", "")
+            Catch ex1 As Exception
+            End Try
         End Try
 
     End Sub
@@ -337,6 +352,10 @@ Partial Public Class clsMyApp
             _Stream.Close()
             _Stream.Dispose()
         Catch ex As Exception
+            Try
+                ErrHandle(ex, "CreateFile", "")
+            Catch ex1 As Exception
+            End Try
         End Try
 
     End Sub
@@ -353,8 +372,9 @@ Partial Public Class clsMyApp
                 For Each col As DataColumn In dtTruncate.Columns
                     sColName = col.ColumnName
                     ' Only the first row is checked. A value whose text is longer than the
-                    ' column's character length, or its numeric precision, counts as too long.
-                    Dim KQ1() As DataRow = myView.Select("column_name= '" & sColName & "' AND DO_DAI < " & Len(dtTruncate.Rows(0)(sColName) & ""))
+                    ' column's character length, or its numeric precision, counts as too long;
+                    ' a max-length column (length -1) never does.
+                    Dim KQ1() As DataRow = myView.Select("column_name= '" & sColName & "' AND DO_DAI >= 0 AND DO_DAI < " & Len(dtTruncate.Rows(0)(sColName) & ""))
                     If KQ1.Length > 0 Then
                         ' Example: column SoTK holding a 15-character value gives "SoTK15". The
                         ' result stays Nothing when there are no rows, nothing is too long, or the

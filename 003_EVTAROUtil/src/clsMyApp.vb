@@ -74,12 +74,13 @@ Partial Public Class clsMyApp
             Key_NguoiLH = readFormFileConfig(m_Doc, CONFIG_NODE_UserInfo & "NguoiLH")
             Key_LaDaiLy = readFormFileConfig(m_Doc, CONFIG_NODE_UserInfo & "LaDaiLy")
 
-            ' Database settings are fixed here; the Login node's database fields are not read.
+            ' The database name and server are fixed here; the database account comes from the
+            ' Login node, its password stored encrypted like the other passwords.
             glbDatabaseName = "ECUS5VNACCS_Mobile"
             glbDatabaseServer = "dbhost.example\SQL2008"
-            glbDatabaseUser = "sa"
+            glbDatabaseUser = readFormFileConfig(m_Doc, CONFIG_NODE_Login & "gsUserName")
             glbUser = "Root"
-            glbDatabasePassword = "<db-password>"
+            glbDatabasePassword = GiaiMa(readFormFileConfig(m_Doc, CONFIG_NODE_Login & "txtDatabasePassword"), Key_MaHoa)
 
             Dim sIPserver As String = readFormFileConfig(m_Doc, CONFIG_NODE_DialUp & "IPServer")
             If sIPserver <> "" Then
@@ -120,7 +121,7 @@ Partial Public Class clsMyApp
 
             If gsIsProxyDomain_VNACCS Is Nothing Then
                 gsIsProxyDomain_VNACCS = ""
-                writeToFileConfig(m_Doc, CONFIG_NODE_UserInfo & "ProxyDomain", "")
+                writeToFileConfig(m_Doc, CONFIG_NODE_DialUp & "ProxyDomain", "")
 
             End If
             ' The general proxy domain always mirrors the VNACCS one.
@@ -141,7 +142,7 @@ Partial Public Class clsMyApp
                 If File.Exists(AppStartupPath & "\Bin5\Install.bat") Then
                     ' Shell returns without waiting for the batch to finish. The one-second sleep
                     ' is the only delay before continuing.
-                    Shell(AppStartupPath & "\Bin5\Install.bat", AppWinStyle.Hide)
+                    Shell("""" & AppStartupPath & "\Bin5\Install.bat""", AppWinStyle.Hide)
                     System.Threading.Thread.Sleep(1000)
                     glbKey_INSTALL_DLL = AppStartupPath
                     writeToFileConfig(m_Doc, "Root/ECUSVAR/KEY_INSTALL_DLL", glbKey_INSTALL_DLL)
@@ -340,6 +341,7 @@ Partial Public Class clsMyApp
                 ' The value is assigned to Byte(). A value of another type fails the conversion,
                 ' and the catch returns "".
                 bvalue = reader.GetValue(ValueName)
+                reader.Close()
             End If
 
             ' Each byte becomes two hex digits and a space, so bytes 0x0A and 0xFF give "0A FF "

@@ -97,7 +97,7 @@ Partial Public Class clsMyApp
             SQLExecuteSQL(strSQL)
 
             ' Insert new User to SYSAPPMENU_USER 
-            strSQL = "Insert into " & "SYSAPPMENU_USER" & "(MenuID, UserID, " & "IsAccess" & ", Created, " & "Edited" & ", " & "Deleted" & ", " & "IsView" & ")" & " Select MenuID, UserID, 1,0,1,0,1 From SYSAPPMENU, SYSAPPUSER Where MenuID not in (Select MenuID From SYSAPPMENU_USER)"
+            strSQL = "Insert into " & "SYSAPPMENU_USER" & "(MenuID, UserID, " & "IsAccess" & ", Created, " & "Edited" & ", " & "Deleted" & ", " & "IsView" & ")" & " Select MenuID, UserID, 1,0,1,0,1 From SYSAPPMENU, SYSAPPUSER Where Not Exists (Select * From SYSAPPMENU_USER Where SYSAPPMENU_USER.MenuID = SYSAPPMENU.MenuID And SYSAPPMENU_USER.UserID = SYSAPPUSER.UserID)"
             SQLExecuteSQL(strSQL)
         End If
 
@@ -119,7 +119,7 @@ Partial Public Class clsMyApp
             SQLExecuteSQL(strSQL)
 
             ' Insert new Group to SYSAPPMENU_GROUP 
-            strSQL = "Insert into " & "SYSAPPMENU_GROUP" & "(MenuID, UserGroupID, " & "IsAccess" & ", Created, " & "Edited" & ", " & "Deleted" & ", " & "IsView" & ")" & " Select MenuID, UserGroupID, 1,0,1,0,1 From SYSAPPMENU, SYSAPPUSERGROUP Where MenuID not in (Select MenuID From SYSAPPMENU_GROUP)"
+            strSQL = "Insert into " & "SYSAPPMENU_GROUP" & "(MenuID, UserGroupID, " & "IsAccess" & ", Created, " & "Edited" & ", " & "Deleted" & ", " & "IsView" & ")" & " Select MenuID, UserGroupID, 1,0,1,0,1 From SYSAPPMENU, SYSAPPUSERGROUP Where Not Exists (Select * From SYSAPPMENU_GROUP Where SYSAPPMENU_GROUP.MenuID = SYSAPPMENU.MenuID And SYSAPPMENU_GROUP.UserGroupID = SYSAPPUSERGROUP.UserGroupID)"
             SQLExecuteSQL(strSQL)
         End If
 
@@ -572,6 +572,7 @@ Partial Public Class clsMyApp
             regkey = reghive.OpenSubKey(Key)
             If Not (regkey Is Nothing) Then
                 strval = regkey.GetValue(ValueName)
+                regkey.Close()
             End If
             Return strval
         Catch ex As Exception
@@ -611,6 +612,7 @@ Partial Public Class clsMyApp
             regkey = reghive.OpenSubKey(Key)
             If Not (regkey Is Nothing) Then
                 strval = regkey.GetValue(ValueName)
+                regkey.Close()
             End If
             Return strval
         Catch ex As Exception

@@ -146,11 +146,17 @@ Public Class CSDLTests
         Assert.False(app.isMenuParent(3))
         Assert.Equal(6L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_USER WHERE UserID=1"))
         Assert.Equal(6L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_GROUP"))
+        ' A user or group added later gets its rights at the next sync.
+        Chay("INSERT INTO SYSAPPUSER VALUES(2, 'nsd2'); INSERT INTO SYSAPPUSERGROUP(UserGroupName) VALUES('Nhóm B');")
+        app.insertMenu(MenuForm(True))
+        Assert.Equal(6L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_USER WHERE UserID=2"))
+        Assert.Equal(6L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_GROUP WHERE UserGroupID=2"))
+        Assert.Equal(12L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_USER"))
 
         ' A menu gone from the form is deleted with its rights.
         app.insertMenu(MenuForm(False))
         Assert.Equal(0L, Chay("SELECT COUNT(*) FROM SYSAPPMENU WHERE MenuCode LIKE 'mnuThuCong%'"))
-        Assert.Equal(3L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_USER"))
+        Assert.Equal(6L, Chay("SELECT COUNT(*) FROM SYSAPPMENU_USER"))
         ' Without users or groups no rights are kept.
         Chay("DELETE FROM SYSAPPUSER; DELETE FROM SYSAPPUSERGROUP;")
         Assert.False(app.CheckTable("SYSAPPUSER"))
@@ -208,8 +214,11 @@ Public Class CSDLTests
                               Assert.Null(app.SQLExecuteScalar("SELECT * FROM KHONGCO"))
                               ' SQL Server's DELETE without FROM fails here: the transaction is rolled back.
                               Assert.False(app.DeleteToKhai("5"))
+                              ' SQL Server's TOP fails here too: the old code is kept.
+                              Assert.Equal("VN", app.GetNewCodeVNACCS5("VN", "SNUOC", "MA_NUOC", "TEN_NUOC"))
                           End Sub)
-        Assert.Equal({"frmErrHandle|SQLOpenDataSet|", "frmErrHandle|SQLExecuteScalar|", "frmErrHandle|SQLExecuteSQLNonQuery|"},
+        Assert.Equal({"frmErrHandle|SQLOpenDataSet|", "frmErrHandle|SQLExecuteScalar|", "frmErrHandle|SQLExecuteSQLNonQuery|",
+                      "frmErrHandle|SQLOpenDataSet|", "frmErrHandle|GetNewCodeVNACCS5|"},
                      thay.Select(Function(s) s.Substring(0, s.IndexOf("|", 13) + 1)))
         Assert.Equal(1L, Chay("SELECT COUNT(*) FROM DTOKHAIMD"))
         Assert.Contains("SELECT * FROM KHONGCO", File.ReadAllText(Path.Combine(Application.StartupPath, "ErrorLog.txt")))

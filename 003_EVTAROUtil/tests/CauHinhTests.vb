@@ -31,6 +31,8 @@ Public Class CauHinhTests
         app.writeNodeFileConfig(clsMyApp.CONFIG_NODE_VNACCS & "Password__8", clsMaHoa.MaHoa("matkhau8", clsMyApp.Key_MaHoa))
         app.writeNodeFileConfig(clsMyApp.CONFIG_NODE_VNACCS & "VNACCS_SERVER_URL", "https://intrctv.vnaccs.customs.gov.vn")
         app.writeNodeFileConfig(clsMyApp.CONFIG_NODE_DialUp & "IPServer", "")
+        app.writeNodeFileConfig(clsMyApp.CONFIG_NODE_Login & "gsUserName", "nsd_csdl")
+        app.writeNodeFileConfig(clsMyApp.CONFIG_NODE_Login & "txtDatabasePassword", clsMaHoa.MaHoa("mkcsdl", clsMyApp.Key_MaHoa))
         app.RegWriteRegistry(clsMyApp.Reg_Key_LocalMachine, clsMyApp.Reg_Key_ECUSVAR, "Send_TypeData", "2")
         app.RegWriteRegistry(clsMyApp.Reg_Key_LocalMachine, clsMyApp.Reg_Key_Login, "glbVanPassword_TRINH_KY", clsMaHoa.MaHoa("kytrinh", clsMyApp.Key_MaHoa))
 
@@ -42,6 +44,8 @@ Public Class CauHinhTests
         Assert.Equal("18A1", app.Key_MaHQCurr)
         Assert.Equal("18", app.Key_CUCHQ)
         Assert.Equal("matkhau8", app.Password__8)
+        Assert.Equal("nsd_csdl", app.glbDatabaseUser)
+        Assert.Equal("mkcsdl", app.glbDatabasePassword)
         Assert.Equal("", app.Test_Password__8)
         Assert.Equal("https://ediconn.vnaccs.customs.gov.vn", app.VNACCS_SERVER_URL)
         Assert.Equal(2, app.glbSend_TypeData)

@@ -10,6 +10,7 @@ Public Class KyTuTests
         Assert.True(app.isCheck_Kytu_an(""))
         Assert.False(app.isCheck_Kytu_an("abc"))
         Assert.Equal("AC 1", app.Replace_Kytu_an("AbCđ 1b"))
+        Assert.Empty(TraLoi(Sub() Assert.Equal("SO 1", app.Replace_Kytu_an("SO " & New String("x"c, 40) & "1"))))
         Assert.True(app.isCheck_Kytu_V("Hàng hóa Việt Nam, số 5"))
         Assert.False(app.isCheck_Kytu_V("Giá €5"))
         Assert.Equal("Giá 5", app.Replace_Kytu_V("Giá €5"))
@@ -41,6 +42,10 @@ Public Class KyTuTests
         Assert.Equal({"txtSO_TK", Nothing}, kq.Take(2))
         ' Detail mode names the field once per failing row.
         Assert.Equal({"MA_HANG", "MA_HANG", Nothing}, app.isValide_an(dsToKhai, dsHang, "IDA", frm, "1").Take(3))
+        For i As Integer = 1 To 120
+            dsHang.Tables(0).Rows.Add("z" & i)
+        Next
+        Assert.Empty(TraLoi(Sub() Assert.Equal(122, app.isValide_an(dsToKhai, dsHang, "IDA", frm, "1").Count(Function(t) t = "MA_HANG"))))
         Assert.Equal({"txtTEN", Nothing}, app.isValide_V(dsToKhai, "IDA", frm).Take(2))
 
         Dim thay = TraLoi(Sub() Assert.Null(app.isValide_V(dsToKhai, "KHONGCO", frm)))

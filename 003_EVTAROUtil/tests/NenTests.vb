@@ -43,13 +43,13 @@ Public Class NenTests
     End Sub
 
     <Fact>
-    Public Sub GiaiNenThuMuc_BoQuaMucRaNgoaiThuMuc()
+    Public Sub GiaiNenThuMuc_ThuMucCon_BoQuaMucRaNgoaiThuMuc()
         Dim goc As String = ThuMucTam()
         Dim dich As String = Path.Combine(goc, "dich") & Path.DirectorySeparatorChar
         Directory.CreateDirectory(dich)
         Dim tepZip As String = Path.Combine(goc, "xau.zip")
         Using s As New ZipOutputStream(File.Create(tepZip)) With {.Password = "ZIP_PASSWORD_PLACEHOLDER"}
-            For Each ten In {"../ngoai.txt", "trong.txt"}
+            For Each ten In {"../ngoai.txt", "con/", "con/chau/sau.txt", "trong.txt"}
                 Dim data() As Byte = Text.Encoding.UTF8.GetBytes(ten)
                 s.PutNextEntry(New ZipEntry(ten) With {.Size = data.Length})
                 s.Write(data, 0, data.Length)
@@ -58,5 +58,9 @@ Public Class NenTests
         app.GiaiNenThuMuc(tepZip, dich)
         Assert.False(File.Exists(Path.Combine(goc, "ngoai.txt")))
         Assert.Equal("trong.txt", File.ReadAllText(dich & "trong.txt"))
+        Assert.Equal("con/chau/sau.txt", File.ReadAllText(dich & "con/chau/sau.txt"))
+        ' The archive is closed again: it can be opened for writing alone.
+        Using New FileStream(tepZip, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
     End Sub
 End Class

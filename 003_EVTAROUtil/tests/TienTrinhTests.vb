@@ -70,8 +70,12 @@ Public Class TienTrinhTests
             Assert.Equal(File.ReadAllBytes(tep), File.ReadAllBytes(Path.Combine(goc, "tokhai.xml")))
             app.CreateFile("OK 20/05/2024", "ftp://127.0.0.1:" & cong & "/trangthai.txt", "nsd", "mk")
             Assert.Equal("OK 20/05/2024", File.ReadAllText(Path.Combine(goc, "trangthai.txt")))
-            ' A wrong password uploads nothing, and nothing is thrown.
-            app.UploadFile(tep, "ftp://127.0.0.1:" & cong & "/sai.xml", "nsd", "sai")
+            ' A wrong password uploads nothing; the error is shown, and nothing is thrown.
+            Dim thay = TraLoi(Sub()
+                                  app.UploadFile(tep, "ftp://127.0.0.1:" & cong & "/sai.xml", "nsd", "sai")
+                                  app.CreateFile("OK", "ftp://127.0.0.1:" & cong & "/sai.txt", "nsd", "sai")
+                              End Sub)
+            Assert.Equal({"frmErrHandle|UploadFile|", "frmErrHandle|CreateFile|"}, thay.Select(Function(s) s.Substring(0, s.IndexOf("|", 13) + 1)))
             Assert.False(File.Exists(Path.Combine(goc, "sai.xml")))
         Finally
             ftp.Kill()
