@@ -99,10 +99,9 @@ namespace CyviZo
 
         private void linkLabel1_LinkClicked(object sender, LinkLabelLinkClickedEventArgs e)
         {
-            // The guide is looked up in the current working directory, which is not always the
-            // executable's folder, for example when the tool is started from a shortcut with
-            // another start-in folder.
-            string str = Directory.GetCurrentDirectory() + @"\\HDSDECUSTOOL.doc";
+            // The guide is looked up beside the executable, whatever the working directory, for
+            // example when the tool is started from a shortcut with another start-in folder.
+            string str = Application.StartupPath + @"\\HDSDECUSTOOL.doc";
             // Opens the document with whatever program Windows associates with .doc; a missing
             // file or no association throws out of this handler.
             Process.Start(str);

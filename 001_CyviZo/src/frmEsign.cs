@@ -917,12 +917,11 @@ namespace CyviZo
                                 }
                                 catch (Exception ex)
                                 {
-                                    // A load failure here leaves Ky altogether: later rows are not
-                                    // signed, the signed list is not renumbered and no summary is
-                                    // shown.
+                                    // A load failure here counts this file as failed; the later
+                                    // rows are still signed, then renumbered and summed up.
                                     MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
-                                    doc.Abort();
-                                    return;
+                                    if (doc != null) doc.Abort();
+                                    break;
                                 }
 
                                 // A failed save is only reported; signing the copy is still
@@ -1129,8 +1128,8 @@ namespace CyviZo
 
                 }
                 // Failures are matched by exact path string. Painting writes "Ký lỗi" into the
-                // bound cell, so the status lasts in the table, and the colour set on the row
-                // style stays as well.
+                // bound cell once, so the status lasts in the table without repainting the row
+                // again, and the colour set on the row style stays as well.
                 if (arrKyLoi != null)
                 {
                     if (arrKyLoi.Count > 0)
@@ -1138,7 +1137,7 @@ namespace CyviZo
                         if (arrKyLoi.Contains(grv.Rows[e.RowIndex].Cells["DuongDan"].Value.ToString()))
                         {
                             grv.Rows[e.RowIndex].DefaultCellStyle.BackColor = Color.Red;
-                            grv.Rows[e.RowIndex].Cells["Ky"].Value = "Ký lỗi";
+                            if (grv.Rows[e.RowIndex].Cells["Ky"].Value.ToString() != "Ký lỗi") grv.Rows[e.RowIndex].Cells["Ky"].Value = "Ký lỗi";
                         }
 
                     }

@@ -195,18 +195,20 @@ namespace ECUSTOOL.Tests
         }
 
         [Fact]
-        public void P9_HuongDan_MoTuThuMucLamViec_KhongMoDuocThiBoXuLyChungBao()
+        public void P9_HuongDan_MoCanhChuongTrinh_KhongMoDuocThiBoXuLyChungBao()
         {
             string cu = Directory.GetCurrentDirectory();
             string ra = AppDomain.CurrentDomain.BaseDirectory;
             // The guide ships beside the program as a Word 97 document (an OLE compound file).
             Assert.Equal(new byte[] { 0xD0, 0xCF, 0x11, 0xE0 }, File.ReadAllBytes(Path.Combine(ra, "HDSDECUSTOOL.doc")).Take(4));
             Win32Exception khongCo, coTep;
+            // The guide is looked up beside the program (here the test runner), whatever the working folder.
+            string canh = Path.Combine(Application.StartupPath, "HDSDECUSTOOL.doc");
             try
             {
                 Directory.SetCurrentDirectory(Tmp);
                 khongCo = Assert.Throws<Win32Exception>(() => Goi(new MAIN(), "linkLabel1_LinkClicked", null, null));
-                Directory.SetCurrentDirectory(ra);
+                File.Copy(Path.Combine(ra, "HDSDECUSTOOL.doc"), canh);
                 // Mono 6.8 finds the file (its backslashes are mapped) but its shell-open never reaches
                 // xdg-open: a present document gives ERROR_ACCESS_DENIED, a missing one ERROR_FILE_NOT_FOUND.
                 coTep = Assert.Throws<Win32Exception>(() => Goi(new MAIN(), "linkLabel1_LinkClicked", null, null));
@@ -214,6 +216,7 @@ namespace ECUSTOOL.Tests
             finally
             {
                 Directory.SetCurrentDirectory(cu);
+                File.Delete(canh);
             }
             Assert.Equal(2, khongCo.NativeErrorCode);
             Assert.Equal(5, coTep.NativeErrorCode);

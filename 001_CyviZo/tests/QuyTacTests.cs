@@ -65,7 +65,7 @@ namespace ECUSTOOL.Tests
         }
 
         [Fact]
-        public void Ky_TepKyLoiToDo_TomTat_PdfKhongDocDuocThiBaoLoiVaDung()
+        public void Ky_TepKyLoiToDo_TomTat_PdfKhongDocDuocThiBaoLoiVaKyTiep()
         {
             string mot = TaoPdf("mot trang.pdf", 1), ba = TaoPdf("ba trang.pdf", 3), hong = Path.Combine(Tmp, "hong.pdf");
             File.WriteAllText(hong, "not a pdf");
@@ -91,7 +91,7 @@ namespace ECUSTOOL.Tests
             Assert.Equal(new[] { ra + "\\ba trang.pdf" }, Cot(Truong<DataGridView>(f, "grdFileDaKy"), "DuongDan"));
             Assert.False(File.Exists(Path.Combine(Tmp, "mot trang-copy.pdf")));
 
-            // A file that PDFTech cannot load either: its message, and signing stops without a summary.
+            // A file that PDFTech cannot load either: its message, it is marked failed and the next file is signed.
             Goi(f, "grdFileCanKy_MouseDown", grd, new MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0));
             Goi(f, "xóaToànBộDanhSáchTệpToolStripMenuItem_Click", null, EventArgs.Empty);
             Goi(f, "grdFileCanKy_DragDrop", grd, Tha(hong, mot));
@@ -103,9 +103,11 @@ namespace ECUSTOOL.Tests
             Khi<frmMsgBox>(b => { tomTat = b.Message; b.Close(); });
             Goi(f, "btnSign_Click", null, EventArgs.Empty);
             Assert.Equal("Error|PDF header signature not found.", loi);
-            Assert.Null(tomTat);
-            Assert.False(File.Exists(Path.Combine(ra, "mot trang.pdf")));
-            Assert.Single(Cot(Truong<DataGridView>(f, "grdFileDaKy"), "DuongDan"));
+            Assert.Equal("Ký thành công: 1 tệp\ntrên tổng số: 2 tệp cần ký!", tomTat);
+            Assert.True(File.Exists(Path.Combine(ra, "mot trang.pdf")));
+            Assert.Equal(new[] { "1", "2" }, Cot(Truong<DataGridView>(f, "grdFileDaKy"), "STT"));
+            grd.Refresh();
+            Assert.Equal("Ký lỗi", Cot(grd, "Ky")[0]);
             f.Close();
         }
 
