@@ -68,6 +68,18 @@ Public Class UpdateOnlineTests
         t.Start()
     End Sub
 
+    ' Closes the first error dialog that opens; the array's one item holds it then.
+    Private Shared Function DongHopLoi() As EVTARO.Util.frmErrHandle()
+        Dim hopLoi(0) As EVTARO.Util.frmErrHandle
+        OnTimer(Function()
+                    hopLoi(0) = Application.OpenForms.OfType(Of EVTARO.Util.frmErrHandle)().FirstOrDefault()
+                    If hopLoi(0) Is Nothing Then Return False
+                    hopLoi(0).Close()
+                    Return True
+                End Function)
+        Return hopLoi
+    End Function
+
     ' Opens the check dialog and closes it once its Timer (2 s) has asked the server.
     Private Function KiemTra(lastUpdate As String) As frmSYS_UpdateOnline
         Dim f As New frmSYS_UpdateOnline With {.lastUpdate = lastUpdate}
@@ -123,13 +135,7 @@ Public Class UpdateOnlineTests
         File.Copy(Path.Combine(ServerDir, "data", "ECUSTOOLUpdate.exe"), Path.Combine(UpdateDir, "ECUSTOOLUpdate.exe"))
         StartServer()
         Dim f As New frmSYS_UpdateOnline With {.lastUpdate = "01/03/2017"}
-        Dim hopLoi As EVTARO.Util.frmErrHandle = Nothing
-        OnTimer(Function()
-                    hopLoi = Application.OpenForms.OfType(Of EVTARO.Util.frmErrHandle)().FirstOrDefault()
-                    If hopLoi Is Nothing Then Return False
-                    hopLoi.Close()
-                    Return True
-                End Function)
+        Dim hopLoi = DongHopLoi()
         OnTimer(Function()
                     If Not f.cmdCapNhat.Enabled Then Return False
                     WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & FreePort())
@@ -138,7 +144,7 @@ Public Class UpdateOnlineTests
                     Return True
                 End Function)
         f.ShowDialog()
-        Assert.Equal("CopyURLFile", hopLoi.Text)
+        Assert.Equal("CopyURLFile", hopLoi(0).Text)
         Assert.Null(DaChay())
         Assert.False(f.IsDisposed)
     End Sub
@@ -160,21 +166,15 @@ Public Class UpdateOnlineTests
     Public Sub MayChuKhongChay_HopLoiTaiVe_ThongBaoInternet_RefreshHoiLai()
         WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & FreePort())
         Dim tv As New frmUpdateTeamview
-        Dim hopLoi As EVTARO.Util.frmErrHandle = Nothing
-        OnTimer(Function()
-                    hopLoi = Application.OpenForms.OfType(Of EVTARO.Util.frmErrHandle)().FirstOrDefault()
-                    If hopLoi Is Nothing Then Return False
-                    hopLoi.Close()
-                    Return True
-                End Function)
+        Dim hopLoi = DongHopLoi()
         OnTimer(Function()
                     tv.cmdCapNhat.PerformClick()
                     tv.Close()
                     Return True
                 End Function)
         tv.ShowDialog()
-        Assert.Equal("CopyURLFile", hopLoi.Text)
-        Assert.StartsWith("System.Net.WebException", hopLoi.Controls.Find("txtChiTiet", True)(0).Text)
+        Assert.Equal("CopyURLFile", hopLoi(0).Text)
+        Assert.StartsWith("System.Net.WebException", hopLoi(0).Controls.Find("txtChiTiet", True)(0).Text)
         Assert.False(File.Exists(Path.Combine(UpdateDir, "TeamViewerQS.exe")))
 
         Dim f As New frmSYS_UpdateOnline With {.lastUpdate = "01/03/2017"}
