@@ -17,7 +17,10 @@ using Xunit;
 
 namespace ECUSTOOL.Tests
 {
-    /// <summary>The jobs P1-P5 and P9 through the forms, as the program joins them.</summary>
+    /// <summary>
+    /// The main window, conversion, signing, its configuration, viewing and the guide, through the
+    /// forms, as the program joins them.
+    /// </summary>
     public class ChuongTrinhTests : HoTro
     {
         static readonly ResourceManager Res = new ResourceManager("ECUSTOOL.Properties.Resources", typeof(MAIN).Assembly);
@@ -32,7 +35,7 @@ namespace ECUSTOOL.Tests
         }
 
         [Fact]
-        public void P1_CuaSoChinh_HinhDoiKhiTroChuot_MoiLienKetMoHopThoai()
+        public void CuaSoChinh_HinhDoiKhiTroChuot_MoiLienKetMoHopThoai()
         {
             MAIN m = new MAIN();
             m.Show();
@@ -65,7 +68,7 @@ namespace ECUSTOOL.Tests
         }
 
         [Fact]
-        public void P2_ChuyenXlsVaDoc_MoKetQua()
+        public void ChuyenXlsVaDoc_MoKetQua()
         {
             string xls = TaoTep("bang.csv", "Ten,SoLuong\nHang A,10\n", "xls");
             string doc = TaoTep("vanban.txt", "Văn bản thử\n", "doc");
@@ -89,7 +92,7 @@ namespace ECUSTOOL.Tests
         }
 
         [Fact]
-        public void P3_KyPdfXlsxDocx_CauHinhTruocLanKyDau()
+        public void KyPdfXlsxDocx_CauHinhTruocLanKyDau()
         {
             string pdf = TaoPdf("hoso.pdf", 2);
             string xlsx = TaoTep("bang.csv", "Ten,SoLuong\nHang A,10\n", "xlsx");
@@ -138,7 +141,7 @@ namespace ECUSTOOL.Tests
         }
 
         [Fact]
-        public void P4_CauHinhQuaLienKet_LuuVaFormMoiDocLai()
+        public void CauHinhQuaLienKet_LuuVaFormMoiDocLai()
         {
             string anh = Path.Combine(Tmp, "chuky.png");
             using (Bitmap b = new Bitmap(4, 2)) b.Save(anh);
@@ -170,7 +173,7 @@ namespace ECUSTOOL.Tests
         }
 
         [Fact]
-        public void P5_XemTep_ChuaCoChuongTrinhDoc_ThongBao_DaDangKy_MoTep()
+        public void XemTep_ChuaCoChuongTrinhDoc_ThongBao_DaDangKy_MoTep()
         {
             // A script under a .docx name: "opening" it runs it, which shows that the file was started.
             string tep = Path.Combine(Tmp, "mo.docx"), dau = Path.Combine(Tmp, "da mo");
@@ -195,7 +198,7 @@ namespace ECUSTOOL.Tests
         }
 
         [Fact]
-        public void P9_HuongDan_MoCanhChuongTrinh_KhongMoDuocThiBoXuLyChungBao()
+        public void HuongDan_MoCanhChuongTrinh_KhongMoDuocThiBoXuLyChungBao()
         {
             string cu = Directory.GetCurrentDirectory();
             string ra = AppDomain.CurrentDomain.BaseDirectory;

@@ -1,8 +1,9 @@
 Imports System.Net.Sockets
 
 ''' <summary>
-''' P6-P8 through the dialogs, against the update server stand-in (stubs/update-server) reached
-''' through the proxy setting, as the program reaches it.
+''' The update check, the update and the TeamViewer download through the dialogs, against the
+''' update server stand-in (stubs/update-server) reached through the proxy setting, as the program
+''' reaches it.
 ''' </summary>
 Public Class UpdateOnlineTests
     Implements IDisposable

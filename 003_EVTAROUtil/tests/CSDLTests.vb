@@ -2,7 +2,7 @@ Imports EVTARO.Util
 Imports Mono.Data.Sqlite
 
 ''' <summary>
-''' U10: the database calls, on a SQLite connection handed in as a caller would (SQL Server can't
+''' The database calls, on a SQLite connection handed in as a caller would (SQL Server can't
 ''' run here). isAccess is set where the given SQL has an Access branch.
 ''' </summary>
 Public Class CSDLTests

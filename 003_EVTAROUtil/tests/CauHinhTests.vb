@@ -1,6 +1,6 @@
 Imports EVTARO.Util
 
-''' <summary>U1: the XML config file behind clsMyApp.</summary>
+''' <summary>The XML config file behind clsMyApp.</summary>
 Public Class CauHinhTests
     Private ReadOnly dir As String = ThuMucTam()
     Private ReadOnly app As New clsMyApp With {.AppStartupPath = dir, .lastUpdate = "01/03/2017"}

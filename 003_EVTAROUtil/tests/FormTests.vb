@@ -1,6 +1,6 @@
 Imports EVTARO.Util
 
-''' <summary>U9: form helpers.</summary>
+''' <summary>Form helpers.</summary>
 Public Class FormTests
     Private ReadOnly app As New clsMyApp
 

@@ -1,6 +1,6 @@
 Imports EVTARO.Util
 
-''' <summary>U5: values and text.</summary>
+''' <summary>Values and text.</summary>
 Public Class GiaTriTests
     Private ReadOnly app As New clsMyApp
 

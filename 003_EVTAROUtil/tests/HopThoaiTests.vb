@@ -1,6 +1,6 @@
 Imports EVTARO.Util
 
-''' <summary>U4: dialogs and errors.</summary>
+''' <summary>Dialogs and errors.</summary>
 Public Class HopThoaiTests
     Private ReadOnly app As New clsMyApp
 

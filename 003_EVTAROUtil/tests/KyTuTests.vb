@@ -1,6 +1,6 @@
 Imports EVTARO.Util
 
-''' <summary>U6: character checks against the EDI templates.</summary>
+''' <summary>Character checks against the EDI templates.</summary>
 Public Class KyTuTests
     Private ReadOnly app As New clsMyApp With {.glbTemplateXML_Path = ThuMucTam()}
 

@@ -1,7 +1,7 @@
 Imports EVTARO.Util
 Imports ICSharpCode.SharpZipLib.Zip
 
-''' <summary>U7: compression and archives.</summary>
+''' <summary>Compression and archives.</summary>
 Public Class NenTests
     Private ReadOnly app As New clsMyApp
 

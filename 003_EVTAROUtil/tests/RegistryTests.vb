@@ -1,7 +1,7 @@
 Imports EVTARO.Util
 Imports Microsoft.Win32
 
-''' <summary>U2: the Windows registry (Mono's emulated store here).</summary>
+''' <summary>The Windows registry (Mono's emulated store here).</summary>
 Public Class RegistryTests
     Implements IDisposable
     Private ReadOnly app As New clsMyApp

@@ -2,7 +2,7 @@ Imports EVTARO.Util
 Imports System.Net
 Imports System.Net.Sockets
 
-''' <summary>U8: processes and FTP (a local pyftpdlib server stands in for the FTP server).</summary>
+''' <summary>Processes and FTP (a local pyftpdlib server stands in for the FTP server).</summary>
 Public Class TienTrinhTests
     Private ReadOnly app As New clsMyApp
     Private ReadOnly dir As String = ThuMucTam()
