@@ -193,8 +193,7 @@ namespace CyviZo
             base.Load += new EventHandler(this.MAIN_Load);
             ((ISupportInitialize) this.picChuyenDinhDang).EndInit();
             ((ISupportInitialize) this.picKy).EndInit();
-            base.ResumeLayout
-            (false);
+            base.ResumeLayout(false);
             base.PerformLayout();
         }
     }

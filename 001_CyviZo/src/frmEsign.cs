@@ -621,7 +621,6 @@ namespace CyviZo
         public bool Issigned(string filename)
         {
             string FullName;
-            bool res;
             FullName = filename;
             FileInfo info = new FileInfo(FullName);
             String extension;
@@ -634,9 +633,8 @@ namespace CyviZo
             switch (fileType)
             {
                 case 0:
-                    return PDFUtil.IsSignedPdf((object)filename);
+                    return PDFUtil.IsSignedPdf(filename);
                 case 1:
-                    res = ESign.isSignedExcel(filename);
                     return ESign.isSignedExcel(filename);
                 default:
                     return false;
@@ -987,7 +985,6 @@ namespace CyviZo
         /// </summary>
         private void grdFileCanKy_CellDoubleClick(object sender, DataGridViewCellEventArgs e)
         {
-            DataGridView dgv = (DataGridView)sender;
             if (e.RowIndex >= 0)
             {
                 XemNoiDungTep();
@@ -1202,7 +1199,6 @@ namespace CyviZo
 
         private void grdFileCanKy_Sorted(object sender, EventArgs e)
         {
-            DataGridView grv = (DataGridView)sender;
             // Renumbers curgrv, which the MouseDown on the header has already set to the grid
             // being sorted.
             FillSTT(curgrv.DataSource as System.Data.DataTable);
